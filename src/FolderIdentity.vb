@@ -1,0 +1,111 @@
+''' <summary>
+''' Records MODULE-IDENTITY and OBJECT-IDENTITY nodes as eight-slot records. The arrays are Shared
+''' and each instance writes from slot 0, so a new instance overwrites earlier records.
+''' </summary>
+Public Class FolderIdentity
+
+    Private Shared BufFld(10000) As String
+    Private Shared BufObj(10000) As String
+    Private Shared BufBas(10000) As String
+
+    Private CntObj As Integer = 0
+    Private CntFld As Integer = 0
+    Private CntBas As Integer = 0
+
+    Private tmp1 As String
+
+    Public Sub New(ByVal BufBas1() As String)
+        ' BufBas now refers to the caller's array itself.
+        BufBas = BufBas1
+        While BufBas(CntBas) IsNot Nothing
+            tmp1 = BufBas(CntBas)
+            tmp1 = tmp1.TrimStart()
+            If tmp1.EndsWith("MODULE-IDENTITY") Then
+                IdentityFld("MODULE-IDENTITY")
+                CntBas += 1
+            ElseIf tmp1.EndsWith("OBJECT-IDENTITY") Then
+                IdentityFld("OBJECT-IDENTITY")
+                CntBas += 1
+            Else
+                CntBas += 1
+            End If
+
+        End While
+    End Sub
+
+    Private Sub IdentityFld(ByVal replStr As String)
+        Dim bool As Boolean = True
+        Dim k As String
+        BufObj(CntObj) = tmp1.Replace(replStr, "").Trim()
+        BufFld(CntFld) = BufObj(CntObj)
+        CntObj += 1
+        CntFld += 1
+
+        BufObj(CntObj) = ".."
+        CntObj += 1
+        BufObj(CntObj) = ""
+        CntObj += 1
+
+        BufObj(CntObj) = ""
+        CntObj += 1
+
+        BufObj(CntObj) = ""
+        CntObj += 1
+        BufObj(CntObj) = ""
+        CntObj += 1
+        bool = True
+        k = CntBas
+        ' Scans from the header line to the first line starting with "::= {". That exact text
+        ' relies on DelEmpLin having collapsed runs of spaces. At the end of data, or at a line
+        ' containing OBJECT-TYPE past its first character, the scan gives up, leaves the parent
+        ' slot empty and rewinds CntBas to the header.
+        While tmp1.TrimStart.StartsWith("::= {") = False
+            tmp1 = BufBas(CntBas)
+            CntBas += 1
+            If tmp1 Is Nothing OrElse tmp1.IndexOf("OBJECT-TYPE") > 0 Then
+                bool = False
+                Exit While
+            End If
+        End While
+
+        If bool Then
+            ' For example, "::= { b 3 }" gives the parent "b 3".
+            BufObj(CntObj) = tmp1.Replace("::= {", "").Replace("}", "").Trim()
+            BufFld(CntFld) = BufObj(CntObj)
+        Else
+            BufObj(CntObj) = ""
+            CntBas = k
+        End If
+
+        CntObj += 1
+        CntFld += 1
+        BufObj(CntObj) = ""
+        CntObj += 1
+        BufFld(CntFld) = ""
+        CntFld += 1
+    End Sub
+
+    ''' <summary>
+    ''' Unlike Folder.AddObj, the passed array is copied whole, so any Nothing slots it holds end up
+    ''' before these records. The result ends with one extra Nothing slot.
+    ''' </summary>
+    Public ReadOnly Property Add(ByVal BufObj() As String) As String()
+        Get
+
+            Dim i As Integer = BufObj.Length
+            Dim j As Integer = 0
+
+            While FolderIdentity.BufObj(j) IsNot Nothing
+                j += 1
+            End While
+            Array.Resize(FolderIdentity.BufObj, j)
+
+            Dim BufObj1(i + j) As String
+            BufObj.CopyTo(BufObj1, 0)
+            FolderIdentity.BufObj.CopyTo(BufObj1, i)
+            Return BufObj1
+        End Get
+
+    End Property
+
+End Class

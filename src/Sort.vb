@@ -1,0 +1,103 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' Selection sort of 8-slot records by OID key into RetBufMan. Records whose OID is "?" or starts
+''' with "!" are left out.
+''' </summary>
+Public Class Sort
+    Dim RetBufMan(50000) As String
+    Dim i As Integer
+    Dim r As Integer = 7
+
+    Dim cntExclude As Long = 0
+
+    Sub New(ByVal BufMan() As String)
+        Dim tTmp As String
+        Dim deb As String
+        Dim posuv As String
+        Dim pomocna As String
+
+        '''''sortiraj linije u BufObj vezane za mib''''''
+        While 1 > 0
+            i = 7
+            ' "aaa" means nothing picked. Every key starts with "_", which orders before "a".
+            tTmp = "aaa"
+            While BufMan(i) IsNot Nothing
+
+                deb = BufMan(i)
+                If deb = "?" Or deb.StartsWith("!") Then
+                    cntExclude += 1
+                Else
+                    'iako je sve obuhvaceno u prethodnom trebao sam paziti i na ovo.....uvijet -
+                    'tehnicka greska- dodao _ na pocetak a na kraj doadao * zasto zato sto nije
+                    'jednoznakovni uvijet jer prepoznaje brojeve..meni se cini da ovdje ne bi 
+                    'mogla bit nikakva dvojba....ja sam uradio dovoljno mogu svim ostalim slucajevima
+                    'vidio sam da i svi ostali to rade nema zasto ja ne bih uz sve 
+                    'moguce priznate slucajnosti...
+
+                    deb.Replace(".", "_")
+
+                    'ovo mislim da radi....Obuhvaca od prvog tekst do brojke - ne znam zasto cu stavio linije iznad
+
+                    '' prvi _ indeks
+                    Dim pozicija As Integer
+                    Dim offset As Integer
+                    Dim pomo As String
+                    Dim ffis As Integer
+
+                    ' The key's last segment is right-padded with zeros to 10 characters, e.g.
+                    ' "1_3_6_1_2" gives "_1_3_6_1_200000000".
+                    deb = "_" + deb
+
+                    pozicija = deb.LastIndexOf("_")
+                    ffis = deb.Length
+                    offset = ffis - pozicija
+                    pomo = deb.Substring(pozicija, offset)
+                    pomo = pomo.PadRight(10, "0"c)
+                    deb = deb.Substring(0, pozicija) + pomo
+
+                    pomocna = deb
+
+                    ''''''
+
+                    If pomocna < tTmp And BufMan(i - 1).EndsWith("*") = False And BufMan(i - 1).EndsWith("?") = False Then
+                        ' Only a strictly smaller key wins, so equal keys keep file order.
+                        tTmp = pomocna
+                        posuv = i
+                    End If
+                End If
+                i += 8
+            End While
+
+            If tTmp = "aaa" Then
+                Exit Sub
+            Else
+                ' The "*" marks the record as taken for later rounds and stays in the caller's
+                ' BufMan.
+                BufMan(CInt(posuv - 1)) += "*"
+                RetBufMan(r - 0) = BufMan(CInt(posuv - 0))
+                RetBufMan(r - 1) = BufMan(CInt(posuv - 1))
+                RetBufMan(r - 2) = BufMan(CInt(posuv - 2))
+                RetBufMan(r - 3) = BufMan(CInt(posuv - 3))
+                RetBufMan(r - 4) = BufMan(CInt(posuv - 4))
+                RetBufMan(r - 5) = BufMan(CInt(posuv - 5))
+                RetBufMan(r - 6) = BufMan(CInt(posuv - 6))
+                RetBufMan(r - 7) = BufMan(CInt(posuv - 7))
+                r += 8
+            End If
+        End While
+    End Sub
+
+    ReadOnly Property RetEcludeCount() As Long
+        Get
+            Return cntExclude
+        End Get
+    End Property
+
+    ReadOnly Property Ret() As String()
+        Get
+            Return RetBufMan
+        End Get
+    End Property
+End Class

@@ -1,0 +1,427 @@
+Imports VB = Microsoft.VisualBasic
+
+''' <summary>
+''' Clients bind to these COM IDs; changing them breaks existing registrations.
+''' </summary>
+<ComClass(load.ClassId, load.InterfaceId, load.EventsId)> _
+Public Class load
+
+#Region "COM GUIDs"
+    Public Const ClassId As String = "f3bc71b0-e211-437f-8f9e-85adf437ae9e"
+    Public Const InterfaceId As String = "9d8e80e1-57bc-44a7-bfa2-2b7daa4f0450"
+    Public Const EventsId As String = "69a16e5e-ad4e-4faf-a2d6-f2a7b9f80e42"
+#End Region
+
+    Private signs As String = "" 'neki znakovi
+
+    Private countObj As Integer = 0
+    Private countImp As Integer = 0
+    Private countBas As Integer = 0
+    Private countMan As Integer = 0
+    Private countFld As Integer = 0
+    Private RangeOfDat As Integer = 0
+
+    Private BufTxt(10000) As String
+
+    ''' <summary>
+    ''' Eight slots per object, read at posuv + 0..7 by Name, Syntax, Units, Access, Status,
+    ''' Description, Parent and OID.
+    ''' </summary>
+    Private BufObj(50000) As String
+    Private BufBas(10000) As String
+    Private BufBasImp(10000) As String
+    Private BufExt(10000) As String
+    Private BufFld(10000) As String
+    'koriste se Bufimp uvijek imp1 samo kao pom.bafer
+    Private BufImp(100) As String
+    Private BufImp1(100) As String
+
+    ''' <summary>
+    ''' Column 0 holds a bound item's name, column 1 the binding trap's name.
+    ''' </summary>
+    Private BufTrp(5000, 1) As String 'trap buffer
+    '' 1 - OID
+
+    Private tmp1 As String
+
+    Private tmpPoz As Integer = 0
+    Private posuv As Integer = 0
+
+    Private cast1 As String = ""
+    Private cntExclude As Long
+    Private unknownParent As String = ""
+    Private MibNotFound As String = ""
+
+    ''' <summary>
+    ''' Writes each folder's OID path into its third BufFld slot by climbing parent names up to
+    ''' "xxxxx". E.g. iso ("xxxxx 1"), org ("iso 3") and dod ("org 6") give dod "1_3_6". Reaching an
+    ''' unknown name prefixes "!_", so item OIDs built on it start with "!" and Sort leaves them
+    ''' out. A parent slot without a space makes Substring throw.
+    ''' </summary>
+    Private Sub ComputeOidForFolders()
+        Dim i As Integer
+        Dim j As Integer
+        Dim Obis As String
+        Dim tmpx As String
+        Dim spizar As Integer
+
+        i = 1
+        While BufFld(i) IsNot Nothing
+            Obis = ""
+            j = 0
+
+            tmpx = BufFld(i)
+            spizar = tmpx.IndexOf(" ")
+            Obis = tmpx.Substring(spizar, tmpx.Length - spizar).Trim
+            signs = tmpx.Substring(0, spizar)
+
+            While 1 > 0
+                j = findObjectParents(signs)
+                If j = -1 Then
+                    If signs = "xxxxx" Then 'dodajem na kraju trap 
+                        Exit While
+                    End If
+
+                    Obis = "!_" & Obis
+                    Exit While
+                End If
+
+                tmpx = BufFld(j + 1)
+                spizar = tmpx.IndexOf(" ")
+                signs = tmpx.Substring(0, spizar)
+                Obis = tmpx.Substring(spizar, tmpx.Length - spizar).Trim & "_" & Obis
+            End While
+
+            BufFld(i + 1) = Obis
+            i += 3
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Appends "," and the trap name to the parent slot of the first record named as the bound
+    ''' item. ComputeOidForItems reads all text after that slot's first space as the object's
+    ''' number, so this must run after it.
+    ''' </summary>
+    Private Sub PutParentTrap()
+        Dim i As Integer
+        Dim j As Integer
+
+        i = 0
+        While BufTrp(i, 0) IsNot Nothing
+            j = 0
+            While BufObj(j) IsNot Nothing
+                If BufObj(j) = BufTrp(i, 0) Then
+                    BufObj(j + 6) += "," & BufTrp(i, 1)
+                    Exit While
+                End If
+                j += 8
+            End While
+            i += 1
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Slot 7 becomes the parent folder's OID, "_", and the object's own number. Folder ifEntry at
+    ''' "1_3_6_1_2_1_2_2_1" with slot 6 "ifEntry 1" gives "1_3_6_1_2_1_2_2_1_1".
+    ''' ComputeOidForFolders must be done first. An unknown parent gives "?", which Next and Sort
+    ''' skip; parent "xxxxx" gives "1".
+    ''' </summary>
+    Private Sub ComputeOidForItems()
+        Dim i As Integer
+        Dim j As Integer
+        Dim Obis As String
+        Dim tmpx As String
+        Dim spizar As Integer
+
+        i = 6
+        While BufObj(i) IsNot Nothing
+            Obis = ""  'Obis - konacna forma OID-a parent... 
+            j = 0
+
+            tmpx = BufObj(i)  'temp
+            spizar = tmpx.IndexOf(" ")
+            Obis = tmpx.Substring(spizar, tmpx.Length - spizar).Trim
+            signs = tmpx.Substring(0, spizar)
+
+            j = findObjectParents(signs)
+            If j = -1 And signs <> "xxxxx" Then 'ovo se desava kad poslan mib nije parsiran i imamo prazno objekat 
+                BufObj(i + 1) = "?"
+
+                Dim objxx As String = ""
+                If (i - 6) >= 0 Then
+                    objxx = BufObj(i - 6)
+                End If
+                unknownParent += "objcet " + objxx + " can't find its parent " + signs + " ; "
+
+            ElseIf j <> -1 Then 'ovo je za signs 
+                tmpx = BufFld(j + 2)
+                BufObj(i + 1) = tmpx + "_" + Obis
+
+            ElseIf signs = "xxxxx" Then 'svi koji nemaju parenta stavi se ispod trap 
+                BufObj(i + 1) = "1"
+            End If
+
+            i += 8
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Index of the first folder name equal to signs (names at 0, 3, 6, ...), or -1.
+    ''' </summary>
+    Private Function findObjectParents(ByVal signs As String) As Integer
+        Dim i As Integer
+
+        i = 0
+        While BufFld(i) IsNot Nothing
+            If BufFld(i) = signs Then
+                Return i
+            End If
+            i += 3
+        End While
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' The " " slots are not Nothing, so Nothing-terminated scans go past this record. parent must
+    ''' be "name number".
+    ''' </summary>
+    Private Sub PutConstFolder(ByVal name As String, ByVal parent As String)
+        BufObj(countObj) = name
+        countObj += 1
+        BufObj(countObj) = ".."
+        countObj += 1
+        BufObj(countObj) = " "
+        countObj += 1
+        BufObj(countObj) = " "
+        countObj += 1
+        BufObj(countObj) = " "
+        countObj += 1
+        BufObj(countObj) = " "
+        countObj += 1
+        BufObj(countObj) = parent
+        countObj += 1
+        BufObj(countObj) = "7  OID"
+        countObj += 1
+
+        BufFld(countFld) = name
+        countFld += 1
+        BufFld(countFld) = parent
+        countFld += 1
+        BufFld(countFld) = ""
+        countFld += 1
+    End Sub
+
+    Public ReadOnly Property Name() As String
+        Get
+            Dim txt As String
+            txt = BufObj(posuv + 0)
+            Return txt
+        End Get
+    End Property
+
+    Public ReadOnly Property Syntax() As String
+        Get
+            Dim txt As String
+            txt = BufObj(posuv + 1)
+            Return txt
+        End Get
+    End Property
+
+    Public ReadOnly Property Units() As String
+        Get
+            Dim txt As String
+            txt = BufObj(posuv + 2)
+            Return txt
+        End Get
+    End Property
+
+    Public ReadOnly Property Access() As String
+        Get
+            Dim text As String
+            Dim temp As Integer
+            Dim temp2 As Integer
+            Dim tempName As Integer
+
+            text = BufObj(posuv + 3)
+            text = text.ToUpper
+            temp = text.Length
+            tempName = text.IndexOf("MAX-ACCESS")
+            temp2 = text.IndexOf("ACCESS")
+
+            ' Only a leading keyword is stripped. "MAX-ACCESS" is 10 characters, "ACCESS" 6. E.g.
+            ' "max-access read-only" gives "2"; an empty slot gives "6".
+            If tempName = 0 Then
+                text = text.Substring(10, temp - 10).Trim
+            ElseIf temp2 = 0 Then
+                text = text.Substring(6, temp - 6).Trim
+            End If
+
+            Select Case text
+                Case "NOACCESS", "NO-ACCESS", "NOT-ACCESSIBLE"
+                    text = "0"
+
+                Case "NOTIFY"
+                    text = "1"
+
+                Case "READONLY", "READ-ONLY"
+                    text = "2"
+
+                Case "WRITEONLY", "WRITE-ONLY"
+                    text = "3"
+
+                Case "READWRITE", "READ-WRITE"
+                    text = "4"
+
+                Case "READCREATE", "READ-CREATE"
+                    text = "5"
+
+                Case Else
+                    text = "6"
+
+            End Select
+
+            Return text
+        End Get
+    End Property
+
+    Public ReadOnly Property Status() As String
+        Get
+            Dim text As String
+            Dim temp As Integer
+            Dim tempName As Integer
+
+            text = BufObj(posuv + 4)
+            text = text.ToUpper
+            temp = text.Length
+            tempName = text.IndexOf("STATUS")
+
+            ' An empty slot gives "4".
+            If tempName = 0 Then
+                text = text.Substring(6, temp - 6).Trim
+            End If
+
+            Select Case text
+                Case "CURRENT"
+                    text = "0"
+
+                Case "DEPRECATED"
+                    text = "1"
+
+                Case "OBSOLETE"
+                    text = "2"
+
+                Case "MANDATORY"
+                    text = "3"
+
+                Case Else
+                    text = "4"
+
+            End Select
+
+            Return text
+        End Get
+    End Property
+
+    Public ReadOnly Property Description() As String
+        Get
+            Dim text As String
+
+            text = BufObj(posuv + 5)
+
+            Return text
+        End Get
+    End Property
+
+    Public ReadOnly Property Parent() As String
+        Get
+            Dim txt As String
+            txt = BufObj(posuv + 6)
+            Return txt
+        End Get
+    End Property
+
+    Public ReadOnly Property OID() As String
+        Get
+            Dim txt As String
+            Dim ch As Integer
+
+            txt = BufObj(posuv + 7)
+
+            If txt.StartsWith("_") Then
+                ch = txt.Length
+                txt = txt.Substring(1, ch - 1)
+            End If
+
+            txt = txt.Replace("_", ".")
+
+            Return txt
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Skips records whose OID is "?". At the end it returns False and resets posuv to 0, so a new
+    ''' pass can start.
+    ''' </summary>
+    Public ReadOnly Property [Next]() As Boolean
+        Get
+            Dim txt As String
+
+            posuv += 8
+            txt = ""
+            Do
+                txt = BufObj(posuv + 7)
+                If txt <> "?" Then
+                    Exit Do
+                End If
+                posuv += 8
+            Loop
+
+            If txt Is Nothing Then
+                posuv = 0
+                Return False
+            Else
+                Return True
+            End If
+        End Get
+    End Property
+
+    Public ReadOnly Property CountOfObjects() As String
+        Get
+            Dim txt As String
+            Dim count As Integer
+            Dim dijeljenje As Double
+
+            count = 0
+            While BufObj(count) IsNot Nothing
+                count += 1
+            End While
+
+            ' e.g. 24 slots give "3"; formatted in the current culture.
+            dijeljenje = count / 8
+            txt = Convert.ToDecimal(dijeljenje).ToString
+
+            Return txt
+        End Get
+    End Property
+
+    Public ReadOnly Property CountOfExcludeObjects() As String
+        Get
+            Dim txt As String
+            txt = Convert.ToDecimal(cntExclude).ToString
+
+            Return txt
+        End Get
+    End Property
+
+    Public ReadOnly Property Unknown_Parents() As String
+        Get
+            Return unknownParent
+        End Get
+    End Property
+
+    Public ReadOnly Property NotFound_Mibs() As String
+        Get
+            Return MibNotFound
+        End Get
+    End Property
+End Class
