@@ -1,12 +1,12 @@
 ''' <summary>
-''' Records MODULE-IDENTITY and OBJECT-IDENTITY nodes as eight-slot records. The arrays are Shared
-''' and each instance writes from slot 0, so a new instance overwrites earlier records.
+''' Records MODULE-IDENTITY and OBJECT-IDENTITY nodes as eight-slot records, and each name and
+''' parent in BufFld. Each instance has its own arrays and writes from slot 0.
 ''' </summary>
 Public Class FolderIdentity
 
-    Private Shared BufFld(10000) As String
-    Private Shared BufObj(10000) As String
-    Private Shared BufBas(10000) As String
+    Private BufFld(10000) As String
+    Private BufObj(10000) As String
+    Private BufBas(10000) As String
 
     Private CntObj As Integer = 0
     Private CntFld As Integer = 0
@@ -95,15 +95,37 @@ Public Class FolderIdentity
             Dim i As Integer = BufObj.Length
             Dim j As Integer = 0
 
-            While FolderIdentity.BufObj(j) IsNot Nothing
+            While Me.BufObj(j) IsNot Nothing
                 j += 1
             End While
-            Array.Resize(FolderIdentity.BufObj, j)
+            Array.Resize(Me.BufObj, j)
 
             Dim BufObj1(i + j) As String
             BufObj.CopyTo(BufObj1, 0)
-            FolderIdentity.BufObj.CopyTo(BufObj1, i)
+            Me.BufObj.CopyTo(BufObj1, i)
             Return BufObj1
+        End Get
+
+    End Property
+
+    ''' <summary>
+    ''' Works like Add but for BufFld.
+    ''' </summary>
+    Public ReadOnly Property AddFld(ByVal BufFld() As String) As String()
+        Get
+
+            Dim i As Integer = BufFld.Length
+            Dim j As Integer = 0
+
+            While Me.BufFld(j) IsNot Nothing
+                j += 1
+            End While
+            Array.Resize(Me.BufFld, j)
+
+            Dim BufFld1(i + j) As String
+            BufFld.CopyTo(BufFld1, 0)
+            Me.BufFld.CopyTo(BufFld1, i)
+            Return BufFld1
         End Get
 
     End Property
