@@ -27,7 +27,8 @@ Public Class Sort
 
                 deb = BufMan(i)
                 If deb = "?" Or deb.StartsWith("!") Then
-                    cntExclude += 1
+                    ' Every round sees the excluded records again; only the first counts them.
+                    If r = 7 Then cntExclude += 1
                 Else
                     'iako je sve obuhvaceno u prethodnom trebao sam paziti i na ovo.....uvijet -
                     'tehnicka greska- dodao _ na pocetak a na kraj doadao * zasto zato sto nije
@@ -73,9 +74,6 @@ Public Class Sort
             If tTmp = "aaa" Then
                 Exit Sub
             Else
-                ' The "*" marks the record as taken for later rounds and stays in the caller's
-                ' BufMan.
-                BufMan(CInt(posuv - 1)) += "*"
                 RetBufMan(r - 0) = BufMan(CInt(posuv - 0))
                 RetBufMan(r - 1) = BufMan(CInt(posuv - 1))
                 RetBufMan(r - 2) = BufMan(CInt(posuv - 2))
@@ -84,6 +82,9 @@ Public Class Sort
                 RetBufMan(r - 5) = BufMan(CInt(posuv - 5))
                 RetBufMan(r - 6) = BufMan(CInt(posuv - 6))
                 RetBufMan(r - 7) = BufMan(CInt(posuv - 7))
+                ' The "*" marks the record as taken for later rounds and stays in the caller's
+                ' BufMan, after the copy.
+                BufMan(CInt(posuv - 1)) += "*"
                 r += 8
             End If
         End While
