@@ -145,8 +145,8 @@ Public Class FolderMultInOne
   End Sub
   ''' <summary>
   ''' Reads field tmp1 at BotheriReg3, which every caller passes as exp. Example: "foo OBJECT
-  ''' IDENTIFIER ::= { iso(1) org(3) dod(6) 1 }" gives "org ... ::= { iso 1 }" and "dod ... ::= {
-  ''' org 3 }", then "foo ... ::= { dod 1 }".
+  ''' IDENTIFIER ::= { iso(1) org(3) dod(6) 1 }" gives "org ... ::= { iso 3 }" and "dod ... ::= {
+  ''' org 6 }", then "foo ... ::= { dod 1 }".
   ''' </summary>
   Private Function Pars(ByVal exp As String, ByVal Buf() As String) As String()
     Dim rx1 As New Regex("_+")
@@ -172,13 +172,13 @@ Public Class FolderMultInOne
     'находятся и удаляются номера объектов
     Dim AlwObjMass1() As String = Regex.Split(Numbered, "[\|]")
     ' For "iso 1| org 3| dod 6|" the split on "|" keeps "parent number" pairs and the split on
-    ' "digits|" keeps the names; name eNum+1 is paired with parent eNum.
+    ' "digits|" keeps the names; name eNum+1 is paired with name eNum and its own number.
     Dim AlwObjMass() As String = Regex.Split(Numbered, "[0-9]+[\|]")
       
     [eNum] = 0
-    ' An empty element ends the list; the last named arc gets no record of its own here.
+    ' An empty element ends the list; the first named arc gets no record of its own here.
     Do While AlwObjMass([eNum] + 1) <> ""
-      ItemLines([eNum]) = AlwObjMass([eNum] + 1) + InStr + " ::= { " + AlwObjMass1([eNum]) + " }"
+      ItemLines([eNum]) = AlwObjMass([eNum] + 1) + InStr + " ::= { " + AlwObjMass([eNum]) + AlwObjMass1([eNum] + 1).Substring(AlwObjMass([eNum] + 1).Length) + " }"
         
       ItemLines([eNum]) = rx4.Replace(ItemLines([eNum]), " ").Trim
         
