@@ -211,6 +211,91 @@ Public Class load
         countFld += 1
     End Sub
 
+    ''' <summary>
+    ''' Reads the MIB at MibPath and every module it imports, directly or through another import,
+    ''' from AppPath\Mibs. Records are then sorted by OID, and Name to OID read the first one.
+    ''' </summary>
+    Public Sub LoadMib(ByVal MibPath As String, ByVal AppPath As String)
+        Dim i As Integer
+
+        PutConstFolder("iso", "xxxxx 1")
+        PutConstFolder("org", "iso 3")
+        PutConstFolder("dod", "org 6")
+        PutConstFolder("internet", "dod 1")
+
+        ReadMib(MibPath, AppPath, False)
+
+        ' ReadMib adds each module's own imports to BufImp, so the list grows while it is walked.
+        i = 0
+        While BufImp(i) IsNot Nothing
+            If BufImp(i).StartsWith("file not found") Then
+                MibNotFound += BufImp(i) + " ; "
+            Else
+                ReadMib(AppPath + "\Mibs\" + BufImp(i), AppPath, True)
+            End If
+            i += 1
+        End While
+
+        ComputeOidForFolders()
+        ComputeOidForItems()
+        PutParentTrap()
+
+        Dim srt As New Sort(New Uniq(BufObj).Ret)
+        cntExclude = srt.RetEcludeCount
+        BufObj = srt.Ret
+    End Sub
+
+    ''' <summary>
+    ''' Reads a comma-separated export into BufObj, sorted by OID.
+    ''' </summary>
+    Public Sub LoadCsv(ByVal MibPath As String)
+        Dim srt As New Sort(New csv(MibPath).Ret)
+        cntExclude = srt.RetEcludeCount
+        BufObj = srt.Ret
+    End Sub
+
+    ''' <summary>
+    ''' Merges one module file's records into BufObj, BufFld and BufTrp, and the modules it imports
+    ''' into BufImp. FolderIdentity copies the arrays it is given whole, so they are cut to their
+    ''' filled part first; the AddObj calls after it give back the full 50001 slots.
+    ''' </summary>
+    Private Sub ReadMib(ByVal MibPath As String, ByVal AppPath As String, ByVal imp As Boolean)
+        Dim dat As New DelEmpLin(MibPath, imp)
+        BufBas = dat.Ret
+        RangeOfDat = dat.RetRangeOfDat
+
+        Dim imps As New Imp(BufBas, "IMPORTS", AppPath)
+        BufImp = New UniqImp(imps(BufImp)).Ret
+
+        Dim ident As New FolderIdentity(BufBas)
+        ReDim Preserve BufObj(Metod.LenActivObj(BufObj) - 1)
+        ReDim Preserve BufFld(Metod.LenActivObj(BufFld) - 1)
+        BufObj = ident.Add(BufObj)
+        BufFld = ident.AddFld(BufFld)
+
+        Dim itm As New Item(BufBas, "OBJECT-TYPE", RangeOfDat)
+        BufObj = itm(BufObj)
+        BufFld = itm.AddFld(BufFld)
+
+        ' GetTrapItems reads the trap records that AddObj cuts, so it goes first.
+        Dim trp As New ItemTrap(BufBas, "NOTIFICATION-TYPE", RangeOfDat)
+        BufTrp = trp(BufTrp)
+        BufObj = trp.AddObj(BufObj)
+        BufFld = trp.AddFld(BufFld)
+
+        Dim fld As New Folder(BufBas, "OBJECT IDENTIFIER", RangeOfDat)
+        BufObj = fld.AddObj(BufObj)
+        BufFld = fld.AddFld(BufFld)
+
+        fld = New Folder(BufBas, "NOTIFICATION-GROUP", RangeOfDat)
+        BufObj = fld.AddObj(BufObj)
+        BufFld = fld.AddFld(BufFld)
+
+        Dim mult As New FolderMultInOne(BufBas, "OBJECT IDENTIFIER", RangeOfDat)
+        BufObj = mult(BufObj)
+        BufFld = mult.AddFld(BufFld)
+    End Sub
+
     Public ReadOnly Property Name() As String
         Get
             Dim txt As String
