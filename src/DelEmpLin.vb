@@ -30,7 +30,7 @@ Public Class DelEmpLin
                 While sr.EndOfStream = False
 
                     If add = 0 Then
-                        tmp1 += sr.ReadLine()
+                        tmp1 += " " + sr.ReadLine()
                     ElseIf add = 1 Then
                         tmp1 = sr.ReadLine()
                     End If
@@ -56,8 +56,8 @@ Public Class DelEmpLin
                         BufBas(countBas) = tmp2
 
                         ' A stored line that opens with a quote sets add to 0. Later lines are
-                        ' then appended to tmp1 with no separator and keep overwriting the same
-                        ' slot until one ends with a quote.
+                        ' then appended to tmp1 after a space and keep overwriting the same slot
+                        ' until one ends with a quote.
                         If tmp2.StartsWith(Chr(34)) Then
                             add = 0
                         End If

@@ -88,7 +88,7 @@ Public Class Folder
                     ' counts only from the second following line, or at the end of data. The
                     ' joined lines are not skipped, so the outer loop still visits each one.
                     i1 = 1
-                    While tmp1.IndexOf("}") < 0
+                    While tmp1.IndexOf("}") < 0 And BufBas(countBas + i1) IsNot Nothing
                         tmp2 = BufBas(countBas + i1)
 
                         If tmp2.EndsWith("OBJECT-GROUP") Or tmp2.EndsWith("MODULE-COMPLIANCE") _
@@ -209,8 +209,8 @@ Public Class Folder
     ''' <summary>
     ''' Both arrays are cut at their first Nothing because CopyTo copies whole arrays, and this
     ''' instance's entries must start right after the caller's last one. The field BufObj is
-    ''' replaced by its trimmed copy. The result has 50001 slots, and a longer total makes CopyTo
-    ''' throw.
+    ''' replaced by its trimmed copy, which keeps one Nothing slot so it can be read again. The
+    ''' result has 50001 slots, and a longer total makes CopyTo throw.
     ''' </summary>
     Public ReadOnly Property AddObj(ByVal BufObj0() As String) As String()
         Get
@@ -227,7 +227,7 @@ Public Class Folder
             While BufObj(j) IsNot Nothing
                 j += 1
             End While
-            Array.Resize(BufObj, j)
+            Array.Resize(BufObj, j + 1)
 
 
             Dim BufObj1(50000) As String
@@ -257,7 +257,7 @@ Public Class Folder
             While BufFld(j) IsNot Nothing
                 j = j + 1
             End While
-            Array.Resize(BufFld, j)
+            Array.Resize(BufFld, j + 1)
 
 
             Dim BufObj1(10000) As String

@@ -55,10 +55,11 @@ Public Class FolderIdentity
         CntObj += 1
         bool = True
         k = CntBas
-        ' Scans from the header line to the first line starting with "::= {". That exact text
-        ' relies on DelEmpLin having collapsed runs of spaces. At the end of data, or at a line
-        ' containing OBJECT-TYPE past its first character, the scan gives up, leaves the parent
-        ' slot empty and rewinds CntBas to the header.
+        ' Scans from the header line to the first line starting with "::= {" and leaves CntBas on
+        ' it. That exact text relies on DelEmpLin having collapsed runs of spaces. At the end of
+        ' data, or at a line containing OBJECT-TYPE past its first character, the scan gives up,
+        ' leaves the parent slot empty and rewinds CntBas to the header. The caller steps past
+        ' either line.
         While tmp1.TrimStart.StartsWith("::= {") = False
             tmp1 = BufBas(CntBas)
             CntBas += 1
@@ -72,6 +73,7 @@ Public Class FolderIdentity
             ' For example, "::= { b 3 }" gives the parent "b 3".
             BufObj(CntObj) = tmp1.Replace("::= {", "").Replace("}", "").Trim()
             BufFld(CntFld) = BufObj(CntObj)
+            CntBas -= 1
         Else
             BufObj(CntObj) = ""
             CntBas = k
@@ -87,7 +89,8 @@ Public Class FolderIdentity
 
     ''' <summary>
     ''' Unlike Folder.AddObj, the passed array is copied whole, so any Nothing slots it holds end up
-    ''' before these records. The result ends with one extra Nothing slot.
+    ''' before these records. The result ends with one extra Nothing slot, and the field keeps one
+    ''' after its filled part, so it can be read again.
     ''' </summary>
     Public ReadOnly Property Add(ByVal BufObj() As String) As String()
         Get
@@ -98,7 +101,7 @@ Public Class FolderIdentity
             While Me.BufObj(j) IsNot Nothing
                 j += 1
             End While
-            Array.Resize(Me.BufObj, j)
+            Array.Resize(Me.BufObj, j + 1)
 
             Dim BufObj1(i + j) As String
             BufObj.CopyTo(BufObj1, 0)
@@ -120,7 +123,7 @@ Public Class FolderIdentity
             While Me.BufFld(j) IsNot Nothing
                 j += 1
             End While
-            Array.Resize(Me.BufFld, j)
+            Array.Resize(Me.BufFld, j + 1)
 
             Dim BufFld1(i + j) As String
             BufFld.CopyTo(BufFld1, 0)

@@ -52,7 +52,7 @@ Public Class FolderMultInOne
     ' Only one character before InStr is anchored, and single spaces must surround InStr and
     ' "::=". Example match: "foo OBJECT IDENTIFIER ::= { iso(1) org(3) 6 }".
     PatternHead = "[A-z,0-9] " + InStr + " ::= "
-    PatternBraces = "\{ +([A-z,0-9]+\([0-9]+\)+ +)+[0-9]+ +\}$"
+    PatternBraces = "\{ +([A-z,0-9,\-]+\([0-9]+\)+ +)+[0-9]+ +\}$"
     PatternFull = PatternHead + PatternBraces
     ObjIdentRx5 = New Regex(PatternFull)
     
@@ -83,7 +83,7 @@ Public Class FolderMultInOne
           ' Joins following lines until "}" appears, the buffer ends, or a line ends with a
           ' definition keyword. And binds tighter than Or, so tmp3 > 1 gates only the OBJECT-TYPE
           ' test.
-          Do While tmp1.IndexOf("}") < 0
+          Do While tmp1.IndexOf("}") < 0 And BufBas(countBas + tmp3) IsNot Nothing
             
             tmp2 = BufBas(countBas + tmp3)
                         
@@ -176,7 +176,8 @@ Public Class FolderMultInOne
     Dim AlwObjMass() As String = Regex.Split(Numbered, "[0-9]+[\|]")
       
     [eNum] = 0
-    ' An empty element ends the list; the first named arc gets no record of its own here.
+    ' An empty element ends the list; the first named arc gets no record of its own here. Each
+    ' record takes the next BufBas1 slot; the caller steps past the last one.
     Do While AlwObjMass([eNum] + 1) <> ""
       ItemLines([eNum]) = AlwObjMass([eNum] + 1) + InStr + " ::= { " + AlwObjMass([eNum]) + AlwObjMass1([eNum] + 1).Substring(AlwObjMass([eNum] + 1).Length) + " }"
         
@@ -184,7 +185,8 @@ Public Class FolderMultInOne
         
       ' The standard root arcs iso, org, dod and internet get no record.
       If Not (AlwObjMass([eNum] + 1).Trim = "iso" Or AlwObjMass([eNum] + 1).Trim = "org" Or AlwObjMass([eNum] + 1).Trim = "dod" Or AlwObjMass([eNum] + 1).Trim = "internet") Then
-        Buf(countBas1 + [eNum]) = ItemLines([eNum])
+        Buf(countBas1) = ItemLines([eNum])
+        countBas1 += 1
   
         GatherFlds(ItemLines([eNum]))
       End If
@@ -208,7 +210,7 @@ Public Class FolderMultInOne
     'запись объекта {последний элемент}
     tmp3 = tmp3 + " {" + str3 + " " + str2 + " }"
         
-    Buf(countBas1 + [eNum]) = tmp3
+    Buf(countBas1) = tmp3
   
     GatherFlds(tmp3)
   
@@ -259,7 +261,7 @@ Public Class FolderMultInOne
   
   ''' <summary>
   ''' Same merge as in Item: the part of BufObj0 before its first Nothing, then this object's
-  ''' entries, in 50001 slots.
+  ''' entries, in 50001 slots. The field keeps one Nothing slot, so it can be read again.
   ''' </summary>
   Default Public ReadOnly Property AddObj(ByVal BufObj0() As String) As String()
     Get
@@ -276,7 +278,7 @@ Public Class FolderMultInOne
         lng2 += 1
       Loop
       
-      Array.Resize(BufObj, lng2)
+      Array.Resize(BufObj, lng2 + 1)
       
       Dim BufObj00(50000) As String
       BufObj0.CopyTo(BufObj00, 0)
@@ -300,7 +302,7 @@ Public Class FolderMultInOne
         lng2 += 1
       Loop
       
-      Array.Resize(BufFld, lng2)
+      Array.Resize(BufFld, lng2 + 1)
       
       Dim BufFld00(10000) As String
       BufFld0.CopyTo(BufFld00, 0)

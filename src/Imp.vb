@@ -48,9 +48,9 @@ Public Class Imp
 
   Private Sub FindImpMibFiles()
     
-    ' The first pass re-reads the InStr line, so a FROM on that line is caught. The line with ";"
-    ' is handled before the loop ends. If the InStr line already holds ";", nothing is read.
-    Do While tmp1.IndexOf(";") = -1
+    ' The first pass re-reads the InStr line, so a FROM on that line is caught, even when the line
+    ' also holds ";". The line with ";" is handled before the loop ends.
+    Do
       tmp1 = BufBas(countBas)
 
       Dim tmp2 As Integer = tmp1.IndexOf("FROM")
@@ -62,7 +62,7 @@ Public Class Imp
       End If
 
       countBas += 1
-    Loop
+    Loop While tmp1.IndexOf(";") = -1
   End Sub
 
   Private Function getImpMib(ByVal AppPath As String) As String()
@@ -78,8 +78,9 @@ Public Class Imp
       tmpImp = BufImp(cltIntr)
       
       ' A name is first tried as a file name as written. Failing that, every *.mib file is
-      ' searched, and the entry becomes the matching file name or "file not found <name>".
-      If My.Computer.FileSystem.GetFileInfo(svMib).Exists = False Then   'файл *.mib не найден, начинаю цикл перебора файлов
+      ' searched, and the entry becomes the matching file name or "file not found <name>", which
+      ' a later read keeps.
+      If My.Computer.FileSystem.GetFileInfo(svMib).Exists = False And tmpImp.StartsWith("file not found") = False Then   'файл *.mib не найден, начинаю цикл перебора файлов
         CycleResult = CycleMib(Path0, tmpImp)
 
         Dim Proverka1 As Boolean = CycleResult.StartsWith("file not found")
@@ -94,7 +95,7 @@ Public Class Imp
   Public ReadOnly Property RetImpMib() As String()
     Get
 
-      ' Each read redoes the whole folder search.
+      ' Each read checks the names again; a "file not found" entry is kept as it is.
       BufImp = getImpMib(AppPath)
 
       Return BufImp
@@ -102,7 +103,7 @@ Public Class Imp
   End Property
   ''' <summary>
   ''' Merges the resolved names after the part of BufImp0 before its first Nothing, into 10001
-  ''' slots.
+  ''' slots. BufImp keeps one Nothing slot, so it can be read again.
   ''' </summary>
   Default Public ReadOnly Property AddImpMib(ByVal BufImp0() As String) As String()
     Get
@@ -121,7 +122,7 @@ Public Class Imp
         lng2 += 1
       Loop
 
-      Array.Resize(BufImp, lng2)
+      Array.Resize(BufImp, lng2 + 1)
 
       Dim BufImp00(10000) As String
       BufImp0.CopyTo(BufImp00, 0)

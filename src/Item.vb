@@ -208,7 +208,7 @@ Public Class Item
     Loop
     
     If blItem Then
-      BufObj(countObj) = tmp1
+      BufObj(countObj) = tmp1.TrimStart()
             
       ' The text continues until a line ends with a double quote; a one-line description that
       ' closes its quote adds nothing.
@@ -294,8 +294,8 @@ Public Class Item
   End Property
   ''' <summary>
   ''' Returns a new array of 50001 slots: the part of BufObj0 before its first Nothing, then this
-  ''' object's entries. BufObj is cut to its used length in place; the caller's array is left as it
-  ''' was.
+  ''' object's entries. BufObj is cut to its used length and one Nothing slot in place, so it can be
+  ''' read again; the caller's array is left as it was.
   ''' </summary>
   Default Public ReadOnly Property AddObj(ByVal BufObj0() As String) As String()
     Get
@@ -312,7 +312,7 @@ Public Class Item
         lng2 += 1
       Loop
       
-      Array.Resize(BufObj, lng2)
+      Array.Resize(BufObj, lng2 + 1)
       
       Dim BufObj00(50000) As String
       BufObj0.CopyTo(BufObj00, 0)
@@ -339,7 +339,7 @@ Public Class Item
         lng2 += 1
       Loop
       
-      Array.Resize(BufFld, lng2)
+      Array.Resize(BufFld, lng2 + 1)
       
       Dim BufFld00(10000) As String
       BufFld0.CopyTo(BufFld00, 0)

@@ -194,7 +194,7 @@ Public Class ItemTrap
 
         '''popunjava object BufObj
         If posuv = True Then
-            BufObj(countObj) = tmp1
+            BufObj(countObj) = tmp1.TrimStart
 
             While tmp1.TrimEnd.EndsWith("""") = False
                 tmp1 = BufBas(countBas)
@@ -289,7 +289,8 @@ Public Class ItemTrap
                 txt = BufObj(k)
                 txt = txt.Replace("BOUNDED TRAP ITEMS:{", "").Replace("}", "").Replace(" ", "")
 
-                BufTmp = Regex.Split(txt, ",")
+                ' A trap with no OBJECTS clause binds no item.
+                If BufObj(k) = "SIMPLE TRAP ITEM" Then BufTmp = New String() {} Else BufTmp = Regex.Split(txt, ",")
 
                 For j = 0 To BufTmp.Length() - 1
                     BufTrp(pomo + j, 0) = BufTmp(j)
@@ -319,7 +320,8 @@ Public Class ItemTrap
 
     ''' <summary>
     ''' Returns the filled entries of BufObj0 then of BufObj in a new 50001-slot array. The field
-    ''' BufObj is trimmed and loses its Nothing terminator, so call GetTrapItems first.
+    ''' BufObj is trimmed to its filled part and one Nothing slot, too short for GetTrapItems's
+    ''' steps of 8, so call GetTrapItems first.
     ''' </summary>
     ReadOnly Property AddObj(ByVal BufObj0() As String) As String()
         Get
@@ -334,7 +336,7 @@ Public Class ItemTrap
             While BufObj(i) IsNot Nothing
                 i += 1
             End While
-            ReDim Preserve BufObj(i - 1)
+            ReDim Preserve BufObj(i)
 
             Dim Buf(50000) As String
             BufObj0.CopyTo(Buf, 0)
@@ -357,7 +359,7 @@ Public Class ItemTrap
             While BufFld(i) IsNot Nothing
                 i += 1
             End While
-            ReDim Preserve BufFld(i - 1)
+            ReDim Preserve BufFld(i)
 
             Dim Buf(10000) As String
             BufFld0.CopyTo(Buf, 0)

@@ -46,7 +46,7 @@ Public Class Metod
                     b = 1
                     ' Joining stops early at a line ending with another definition keyword.
                     ' OBJECT-TYPE counts only from the second following line.
-                    While t.IndexOf("::=") < 0
+                    While t.IndexOf("::=") < 0 And BufBas(i + b) IsNot Nothing
                         tmp = BufBas(i + b)
 
                         If tmp.EndsWith("OBJECT-GROUP") Or tmp.EndsWith("MODULE-COMPLIANCE") Or _

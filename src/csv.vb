@@ -128,8 +128,8 @@ Public Class csv
             Do While sr.EndOfStream = False
                 InpStr = sr.ReadLine()
 
-                ' Lines starting with "##" are skipped and take no row.
-                If InpStr.StartsWith("##") Then
+                ' Lines starting with "##", and empty lines, are skipped and take no row.
+                If InpStr.StartsWith("##") Or InpStr = "" Then
                     Continue Do
                 End If
 

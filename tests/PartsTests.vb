@@ -31,7 +31,7 @@ Public Class PartsTests
     <Fact>
     Public Sub ItemJoinsClausesOverLinesAndKeepsMissingOnesInTheirSlots()
         Dim lines() As String = {"ifType OBJECT-TYPE", "SYNTAX INTEGER { up(1),", "down(2) }", "MAX-ACCESS read-only",
-                                 "STATUS current", "DESCRIPTION ""one", "two""", "::= { ifEntry 3 }", Nothing}
+                                 "STATUS current", "    DESCRIPTION ""one", "two""", "::= { ifEntry 3 }", Nothing}
         Dim itm As New Item(lines, "OBJECT-TYPE", 0)
 
         Assert.Equal({"ifType", "INTEGER { up(1), down(2) }", "    UNITS      """"", "MAX-ACCESS read-only",
@@ -42,13 +42,16 @@ Public Class PartsTests
 
     <Fact>
     Public Sub ItemTrapBindsItsObjectsToTheTrap()
-        Dim lines() As String = {"linkDown NOTIFICATION-TYPE", "OBJECTS { ifIndex, ifType }", "STATUS current", "::= { traps 1 }",
+        Dim lines() As String = {"linkDown NOTIFICATION-TYPE", "OBJECTS { ifIndex, ifType }", "STATUS current", "  DESCRIPTION ""Down.""", "::= { traps 1 }",
                                  "coldStart NOTIFICATION-TYPE", "STATUS current", "::= { traps 2 }", Nothing}
         Dim trp As New ItemTrap(lines, "NOTIFICATION-TYPE", 0)
         Dim bound = trp(New String(5000, 1) {})
 
         Assert.Equal({"ifIndex", "linkDown", "ifType", "linkDown"}, {bound(0, 0), bound(0, 1), bound(1, 0), bound(1, 1)})
-        Assert.Equal("SIMPLE TRAP ITEM", trp.AddObj(New String(0) {})(9))
+        Assert.Null(bound(2, 0))
+        Dim recs = trp.AddObj(New String(0) {})
+        Assert.Equal("""Down.""", recs(5))
+        Assert.Equal("SIMPLE TRAP ITEM", recs(9))
     End Sub
 
     <Fact>
@@ -58,6 +61,29 @@ Public Class PartsTests
 
         lines = {"grp NOTIFICATION-GROUP", "NOTIFICATIONS { linkDown }", "STATUS current", "::= { groups 1 }", Nothing}
         Assert.Equal({"grp", "groups 1", ""}, Filled(New Folder(lines, "NOTIFICATION-GROUP", 0).AddFld(New String(0) {})))
+    End Sub
+
+    <Fact>
+    Public Sub FolderMultInOneListsEveryArcOfEveryAssignment()
+        Dim lines() As String = {"a OBJECT IDENTIFIER ::= { iso(1) org(3) x(5) 1 }", "b OBJECT IDENTIFIER ::= { iso(1) org(3) y(7) 2 }", Nothing}
+        Dim mult As New FolderMultInOne(lines, "OBJECT IDENTIFIER", 0)
+
+        Assert.Equal({"x OBJECT IDENTIFIER ::= { org 5 }", "a OBJECT IDENTIFIER ::= { x  1 }",
+                      "y OBJECT IDENTIFIER ::= { org 7 }", "b OBJECT IDENTIFIER ::= { y  2 }"}, Filled(mult.RetTxt))
+    End Sub
+
+    <Fact>
+    Public Sub MergesGiveTheSameRecordsWhenReadAgain()
+        Dim ident As New FolderIdentity({"m MODULE-IDENTITY", "::= { x 1 }", Nothing})
+        Assert.Equal({"m", "..", "", "", "", "", "x 1", ""}, Filled(ident.Add(New String() {})))
+        Assert.Equal({"m", "..", "", "", "", "", "x 1", ""}, Filled(ident.Add(New String() {})))
+
+        Dim mult As New FolderMultInOne({"a OBJECT IDENTIFIER ::= { iso(1) x(5) 1 }", Nothing}, "OBJECT IDENTIFIER", 0)
+        Assert.Equal(Filled(mult(New String(0) {})), Filled(mult(New String(0) {})))
+
+        Dim imps As New Imp(New DelEmpLin(IO.Path.Combine(Data, "BOX-MIB"), False).Ret, "IMPORTS", Data)
+        Dim found = Filled(imps(New String(0) {}))
+        Assert.Equal(found, Filled(imps.RetImpMib))
     End Sub
 
     <Fact>
