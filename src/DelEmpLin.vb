@@ -26,7 +26,7 @@ Public Class DelEmpLin
 
             Using sr As IO.StreamReader = IO.File.OpenText(MibPath)
 
-                'Èñêëþ÷åíèå ïóñòûõ ñòðîê
+                'Исключение пустых строк
                 While sr.EndOfStream = False
 
                     If add = 0 Then

@@ -56,7 +56,7 @@ Public Class Folder
                     i2 = 1
                     While BufBas(countBas + i2) IsNot Nothing
 
-                        Dim NextLine As String = BufBas(countBas + i2) 'Ñòðîêà ñëåäóþùàÿ çà íîâîé ñòðîêîé
+                        Dim NextLine As String = BufBas(countBas + i2) 'Строка следующая за новой строкой
 
                         If p5.IsMatch(NextLine) Then
                             BufBas1(countBas1) = tmp1

@@ -29,30 +29,30 @@ Public Class csv
             ' Row 0 is preceded by a placeholder record, so the output holds one more record than
             ' there are rows. BufObj's 50001 slots fit at most 6249 rows.
             If Index = 0 Then
-                BufObj(j + 0) = "FictiveItem" 'Ìîæíî íàçâàòü â RegExTestWin.. 1.– Íàçâàíèå îáúåêòà
+                BufObj(j + 0) = "FictiveItem" 'Можно назвать в RegExTestWin.. 1.– Название объекта
                 BufObj(j + 1) = "syntax" '2.– SYNTAX 
                 BufObj(j + 2) = "" '3.– DEFVAL 
-                BufObj(j + 3) = "1" '4.– Òèï ìåòêè äîñòóïà (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
+                BufObj(j + 3) = "1" '4.– Тип метки доступа (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
                 BufObj(j + 4) = "" '5.– Key
-                BufObj(j + 5) = "Description" '6.7.– Îïèñàíèå.
-                BufObj(j + 6) = "" '8.– eq-2 ( êîíñòàíòà )
+                BufObj(j + 5) = "Description" '6.7.– Описание.
+                BufObj(j + 6) = "" '8.– eq-2 ( константа )
                 BufObj(j + 7) = "_1_1" '9.– oid
                 j += 8
             End If
 
-            BufObj(j + 0) = BufBas(Index, cOid + 0) '1.– Íàçâàíèå îáúåêòà
+            BufObj(j + 0) = BufBas(Index, cOid + 0) '1.– Название объекта
             BufObj(j + 1) = Retype(BufBas(Index, cOid + 5)) '2.– SYNTAX 
             BufObj(j + 2) = "" '3.– DEFVAL 
             ' Column 4 is read as a number: 0 means writable and any other number read-only. A
             ' non-numeric value makes CDbl throw.
             If CDbl(BufBas(Index, cOid + 4)) = CDbl(0) Then
-                BufObj(j + 3) = "READ-WRITE" '4.– Òèï ìåòêè äîñòóïà (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
+                BufObj(j + 3) = "READ-WRITE" '4.– Тип метки доступа (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
             Else
-                BufObj(j + 3) = "READ-ONLY" '4.– Òèï ìåòêè äîñòóïà (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
+                BufObj(j + 3) = "READ-ONLY" '4.– Тип метки доступа (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
             End If
             BufObj(j + 4) = "" '5.– Key
-            BufObj(j + 5) = BufBas(Index, cOid + 7) '6.7.– Îïèñàíèå.
-            BufObj(j + 6) = "" '8.– eq-2 ( êîíñòàíòà )
+            BufObj(j + 5) = BufBas(Index, cOid + 7) '6.7.– Описание.
+            BufObj(j + 6) = "" '8.– eq-2 ( константа )
 
             ' Columns 2 and 3 are joined and every ".0" is removed before dots become underscores.
             ' For example, "1.3.6" and "4.0" give "1_3_6_4".
