@@ -8,10 +8,10 @@ Public Class DelEmpLin
     Private countBas As Integer = 0
     Private BufBas(50000) As String
 
-    Private BotheriReg1 As New System.Text.RegularExpressions.Regex("[^A-z,0-9,\.,{,},;,(,),\[,\],:,=,\-,\""]")
-    Private BotheriReg2 As New System.Text.RegularExpressions.Regex("^\-+")
-    Private BotheriReg3 As New System.Text.RegularExpressions.Regex(" +")
-    Private BotheriReg4 As New System.Text.RegularExpressions.Regex("\ +")
+    Private NonMibCharReg As New System.Text.RegularExpressions.Regex("[^A-z,0-9,\.,{,},;,(,),\[,\],:,=,\-,\""]")
+    Private LeadingDashReg As New System.Text.RegularExpressions.Regex("^\-+")
+    Private SpaceRunReg As New System.Text.RegularExpressions.Regex(" +")
+    Private EscapedSpaceRunReg As New System.Text.RegularExpressions.Regex("\ +")
     Private EmptLinReg As New System.Text.RegularExpressions.Regex("[A-z,0-9,{,},;,(,),\[,\],:,=,-,\""]")
 
     Private M As System.Text.RegularExpressions.Match
@@ -47,10 +47,10 @@ Public Class DelEmpLin
 
                     ' Characters outside the class become spaces. Commas stay because they appear
                     ' literally in the class.
-                    tmp2 = BotheriReg1.Replace(tmp1, " ").Trim()
-                    tmp2 = BotheriReg2.Replace(tmp2, " ").Trim()
-                    tmp2 = BotheriReg3.Replace(tmp2, " ").Trim()
-                    tmp2 = BotheriReg4.Replace(tmp2, " ").Trim()
+                    tmp2 = NonMibCharReg.Replace(tmp1, " ").Trim()
+                    tmp2 = LeadingDashReg.Replace(tmp2, " ").Trim()
+                    tmp2 = SpaceRunReg.Replace(tmp2, " ").Trim()
+                    tmp2 = EscapedSpaceRunReg.Replace(tmp2, " ").Trim()
 
                     If M.Success Then
                         BufBas(countBas) = tmp2

@@ -38,7 +38,7 @@ Public Class Folder
         Dim p5 As New System.Text.RegularExpressions.Regex("[ ]*:[ ]*:[ ]*=[ ]+\{[ ]+[A-z,0-9]+[ ]+[0-9]+[ ]+\}")
         Dim p6 As New System.Text.RegularExpressions.Regex("[ ]*[A-z,0-9]+[ ]*NOTIFICATION-GROUP[ ]*")
 
-        Dim i1, i2, metra1 As Integer
+        Dim i1, i2, lineLen As Integer
         Dim tmp3, tmp4 As String
 
         While BufBas(countBas) IsNot Nothing
@@ -110,11 +110,11 @@ Public Class Folder
                     ' b 3 }" becomes "a X ::= { b 3 }".
                     i1 = tmp1.IndexOf(InStr)
                     i2 = tmp1.IndexOf("::=")
-                    metra1 = tmp1.Length
+                    lineLen = tmp1.Length
 
                     If i1 <> -1 And i2 <> -1 Then
                         tmp3 = tmp1.Substring(0, i1)
-                        tmp4 = tmp1.Substring(i2, metra1 - i2)
+                        tmp4 = tmp1.Substring(i2, lineLen - i2)
                         tmp1 = tmp3 + InStr + " " + tmp4
 
                     End If

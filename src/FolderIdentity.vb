@@ -34,7 +34,7 @@ Public Class FolderIdentity
     End Sub
 
     Private Sub IdentityFld(ByVal replStr As String)
-        Dim bool As Boolean = True
+        Dim found As Boolean = True
         Dim k As String
         BufObj(CntObj) = tmp1.Replace(replStr, "").Trim()
         BufFld(CntFld) = BufObj(CntObj)
@@ -53,7 +53,7 @@ Public Class FolderIdentity
         CntObj += 1
         BufObj(CntObj) = ""
         CntObj += 1
-        bool = True
+        found = True
         k = CntBas
         ' Scans from the header line to the first line starting with "::= {" and leaves CntBas on
         ' it. That exact text relies on DelEmpLin having collapsed runs of spaces. At the end of
@@ -64,12 +64,12 @@ Public Class FolderIdentity
             tmp1 = BufBas(CntBas)
             CntBas += 1
             If tmp1 Is Nothing OrElse tmp1.IndexOf("OBJECT-TYPE") > 0 Then
-                bool = False
+                found = False
                 Exit While
             End If
         End While
 
-        If bool Then
+        If found Then
             ' For example, "::= { b 3 }" gives the parent "b 3".
             BufObj(CntObj) = tmp1.Replace("::= {", "").Replace("}", "").Trim()
             BufFld(CntFld) = BufObj(CntObj)

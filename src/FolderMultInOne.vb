@@ -24,12 +24,12 @@ Public Class FolderMultInOne
   Dim ObjIdentRx5 As Regex
   Dim strf1 As String
  
-  Dim BotheriReg1 As Regex
+  Dim ArcNumberReg As Regex
   Dim strf2 As String
   
-  Dim BotheriReg2 As Regex
+  Dim NumberBraceReg As Regex
   
-  Dim BotheriReg3 As Regex
+  Dim BracesReg As Regex
   
   Dim tmp1 As String
   Dim tmp2 As String
@@ -57,12 +57,12 @@ Public Class FolderMultInOne
     ObjIdentRx5 = New Regex(PatternFull)
     
     strf1 = "[(][0-9]+[)]"
-    BotheriReg1 = New Regex(strf1)
+    ArcNumberReg = New Regex(strf1)
     
     strf2 = "[0-9]+[ ]+[}]"
-    BotheriReg2 = New Regex(strf2)
+    NumberBraceReg = New Regex(strf2)
     
-    BotheriReg3 = New Regex(PatternBraces)
+    BracesReg = New Regex(PatternBraces)
     
     Do While BufBas(countBas) IsNot Nothing
       
@@ -144,7 +144,7 @@ Public Class FolderMultInOne
     countBas = 0
   End Sub
   ''' <summary>
-  ''' Reads field tmp1 at BotheriReg3, which every caller passes as exp. Example: "foo OBJECT
+  ''' Reads field tmp1 at BracesReg, which every caller passes as exp. Example: "foo OBJECT
   ''' IDENTIFIER ::= { iso(1) org(3) dod(6) 1 }" gives "org ... ::= { iso 3 }" and "dod ... ::= {
   ''' org 6 }", then "foo ... ::= { dod 1 }".
   ''' </summary>
@@ -170,21 +170,21 @@ Public Class FolderMultInOne
     Dim Numbered As String = Joined.Substring(0, pos)
       
     'находятся и удаляются номера объектов
-    Dim AlwObjMass1() As String = Regex.Split(Numbered, "[\|]")
+    Dim ArcPairs() As String = Regex.Split(Numbered, "[\|]")
     ' For "iso 1| org 3| dod 6|" the split on "|" keeps "parent number" pairs and the split on
     ' "digits|" keeps the names; name eNum+1 is paired with name eNum and its own number.
-    Dim AlwObjMass() As String = Regex.Split(Numbered, "[0-9]+[\|]")
+    Dim ArcNames() As String = Regex.Split(Numbered, "[0-9]+[\|]")
       
     [eNum] = 0
     ' An empty element ends the list; the first named arc gets no record of its own here. Each
     ' record takes the next BufBas1 slot; the caller steps past the last one.
-    Do While AlwObjMass([eNum] + 1) <> ""
-      ItemLines([eNum]) = AlwObjMass([eNum] + 1) + InStr + " ::= { " + AlwObjMass([eNum]) + AlwObjMass1([eNum] + 1).Substring(AlwObjMass([eNum] + 1).Length) + " }"
+    Do While ArcNames([eNum] + 1) <> ""
+      ItemLines([eNum]) = ArcNames([eNum] + 1) + InStr + " ::= { " + ArcNames([eNum]) + ArcPairs([eNum] + 1).Substring(ArcNames([eNum] + 1).Length) + " }"
         
       ItemLines([eNum]) = rx4.Replace(ItemLines([eNum]), " ").Trim
         
       ' The standard root arcs iso, org, dod and internet get no record.
-      If Not (AlwObjMass([eNum] + 1).Trim = "iso" Or AlwObjMass([eNum] + 1).Trim = "org" Or AlwObjMass([eNum] + 1).Trim = "dod" Or AlwObjMass([eNum] + 1).Trim = "internet") Then
+      If Not (ArcNames([eNum] + 1).Trim = "iso" Or ArcNames([eNum] + 1).Trim = "org" Or ArcNames([eNum] + 1).Trim = "dod" Or ArcNames([eNum] + 1).Trim = "internet") Then
         Buf(countBas1) = ItemLines([eNum])
         countBas1 += 1
   
@@ -196,16 +196,16 @@ Public Class FolderMultInOne
 
     ' Removing "(n)" and up to three "n }" parts leaves the last named arc and the final number,
     ' e.g. "dod" and "1".
-    tmp2 = BotheriReg1.Replace(exp, "")
+    tmp2 = ArcNumberReg.Replace(exp, "")
     Dim str1 As String = tmp2.Replace("}", "").Trim
     pos = str1.LastIndexOf(" ")
     Dim str2 As String = str1.Substring(pos, str1.Length - pos)
            
-    str1 = BotheriReg2.Replace(tmp2, "", 3).Trim
+    str1 = NumberBraceReg.Replace(tmp2, "", 3).Trim
     pos = str1.LastIndexOf(" ")
     Dim str3 As String = str1.Substring(pos, str1.Length - pos)
            
-    tmp3 = BotheriReg3.Replace(tmp1, "").Trim
+    tmp3 = BracesReg.Replace(tmp1, "").Trim
         
     'запись объекта {последний элемент}
     tmp3 = tmp3 + " {" + str3 + " " + str2 + " }"
@@ -222,9 +222,9 @@ Public Class FolderMultInOne
   ''' ::= { org 3 }" gives "dod" and "org 3".
   ''' </summary>
   Private Sub GatherFlds(ByVal exp As String)
-    Dim ret12 As Integer
-    ret12 = exp.IndexOf(InStr)
-    BufObj(countObj) = exp.Substring(0, ret12).Trim.Replace(CStr(InStr), "OBJECT IDENTIFIER")
+    Dim namePos As Integer
+    namePos = exp.IndexOf(InStr)
+    BufObj(countObj) = exp.Substring(0, namePos).Trim.Replace(CStr(InStr), "OBJECT IDENTIFIER")
           
     BufFld(countFld) = BufObj(countObj)
     countObj += 1

@@ -70,12 +70,12 @@ Public Class Imp
     Dim svMib As String
     Dim tmpImp As String, CycleResult As String
     
-    Dim cltIntr As Integer
-    Do While BufImp(cltIntr) IsNot Nothing
+    Dim index As Integer
+    Do While BufImp(index) IsNot Nothing
       
-      svMib = Path0 + BufImp(cltIntr)
+      svMib = Path0 + BufImp(index)
       
-      tmpImp = BufImp(cltIntr)
+      tmpImp = BufImp(index)
       
       ' A name is first tried as a file name as written. Failing that, every *.mib file is
       ' searched, and the entry becomes the matching file name or "file not found <name>", which
@@ -84,9 +84,9 @@ Public Class Imp
         CycleResult = CycleMib(Path0, tmpImp)
 
         Dim Proverka1 As Boolean = CycleResult.StartsWith("file not found")
-        BufImp(cltIntr) = CycleResult
+        BufImp(index) = CycleResult
       End If
-      cltIntr += 1
+      index += 1
     Loop
     
     Return BufImp
@@ -142,12 +142,12 @@ Public Class Imp
     Dim subFile As FileInfo
     Dim file As FileInfo()
     
-    Dim TmpStr1 As String = "*.mib"
+    Dim mask As String = "*.mib"
     
     dirInfo = New DirectoryInfo(Path)
 
-    subDir = dirInfo.GetDirectories(TmpStr1, SearchOption.TopDirectoryOnly)
-    file = dirInfo.GetFiles(TmpStr1, SearchOption.TopDirectoryOnly)
+    subDir = dirInfo.GetDirectories(mask, SearchOption.TopDirectoryOnly)
+    file = dirInfo.GetFiles(mask, SearchOption.TopDirectoryOnly)
 
     For Each subFile In file
             
@@ -164,8 +164,8 @@ Public Class Imp
   Private Function SerchMibDef(ByVal MibPath As String, ByVal MibName As String) As Boolean
     ' Matches a trimmed line such as "X-MIB DEFINITIONS ::= BEGIN", with spaces allowed around the
     ' colons. Requiring a space after the name keeps "X-MIB-EXT" from matching "X-MIB".
-    Dim TmpStr00 As String = "^" + MibName + "[ ]+DEFINITIONS[ ]+:[ ]*:[ ]*=[ ]+BEGIN[ ]*"
-    Dim rx As New Regex(TmpStr00)
+    Dim pattern As String = "^" + MibName + "[ ]+DEFINITIONS[ ]+:[ ]*:[ ]*=[ ]+BEGIN[ ]*"
+    Dim rx As New Regex(pattern)
     
     Using sr As StreamReader = File.OpenText(MibPath)     'открывается файл мибы
       Dim line As String

@@ -52,7 +52,7 @@ Public Class Item
     
     Dim blItem As Boolean = True
     Dim vl As Integer = 0
-    Dim tr As Boolean = False
+    Dim isFld As Boolean = False
     
     Dim tmp9 As String = tmp1.Replace(CStr(" " + InStr), "").Trim()  ' тут удаляется пробел и  название пер установленное в InStr
     BufObj(countObj) = tmp9  ' имя элемента записывается в bufObj
@@ -64,7 +64,7 @@ Public Class Item
     ' then an empty separator.
     If tmp9.EndsWith("Entry") Or tmp9.EndsWith("Table") Then
             
-      tr = True
+      isFld = True
       BufFld(countFld) = tmp9
       countFld += 1
       
@@ -265,7 +265,7 @@ Public Class Item
       tmp9 = tmp1.Replace("::= {", "").Replace("}", "").Trim()
       BufObj(countObj) = tmp9
       
-      If tr Then
+      If isFld Then
         BufFld(countFld) = tmp9
         countFld += 1
         BufFld(countFld) = ""

@@ -13,8 +13,8 @@ Public Class Sort
     Dim cntExclude As Long = 0
 
     Sub New(ByVal BufMan() As String)
-        Dim tTmp As String
-        Dim deb As String
+        Dim minKey As String
+        Dim key As String
         Dim posuv As String
         Dim pomocna As String
 
@@ -22,11 +22,11 @@ Public Class Sort
         While 1 > 0
             i = 7
             ' "aaa" means nothing picked. Every key starts with "_", which orders before "a".
-            tTmp = "aaa"
+            minKey = "aaa"
             While BufMan(i) IsNot Nothing
 
-                deb = BufMan(i)
-                If deb = "?" Or deb.StartsWith("!") Then
+                key = BufMan(i)
+                If key = "?" Or key.StartsWith("!") Then
                     ' Every round sees the excluded records again; only the first counts them.
                     If r = 7 Then cntExclude += 1
                 Else
@@ -37,7 +37,7 @@ Public Class Sort
                     'vidio sam da i svi ostali to rade nema zasto ja ne bih uz sve 
                     'moguce priznate slucajnosti...
 
-                    deb.Replace(".", "_")
+                    key.Replace(".", "_")
 
                     'ovo mislim da radi....Obuhvaca od prvog tekst do brojke - ne znam zasto cu stavio linije iznad
 
@@ -45,33 +45,33 @@ Public Class Sort
                     Dim pozicija As Integer
                     Dim offset As Integer
                     Dim pomo As String
-                    Dim ffis As Integer
+                    Dim keyLen As Integer
 
                     ' The key's last segment is right-padded with zeros to 10 characters, e.g.
                     ' "1_3_6_1_2" gives "_1_3_6_1_200000000".
-                    deb = "_" + deb
+                    key = "_" + key
 
-                    pozicija = deb.LastIndexOf("_")
-                    ffis = deb.Length
-                    offset = ffis - pozicija
-                    pomo = deb.Substring(pozicija, offset)
+                    pozicija = key.LastIndexOf("_")
+                    keyLen = key.Length
+                    offset = keyLen - pozicija
+                    pomo = key.Substring(pozicija, offset)
                     pomo = pomo.PadRight(10, "0"c)
-                    deb = deb.Substring(0, pozicija) + pomo
+                    key = key.Substring(0, pozicija) + pomo
 
-                    pomocna = deb
+                    pomocna = key
 
                     ''''''
 
-                    If pomocna < tTmp And BufMan(i - 1).EndsWith("*") = False And BufMan(i - 1).EndsWith("?") = False Then
+                    If pomocna < minKey And BufMan(i - 1).EndsWith("*") = False And BufMan(i - 1).EndsWith("?") = False Then
                         ' Only a strictly smaller key wins, so equal keys keep file order.
-                        tTmp = pomocna
+                        minKey = pomocna
                         posuv = i
                     End If
                 End If
                 i += 8
             End While
 
-            If tTmp = "aaa" Then
+            If minKey = "aaa" Then
                 Exit Sub
             Else
                 RetBufMan(r - 0) = BufMan(CInt(posuv - 0))

@@ -12,7 +12,7 @@ Public Class load
     Public Const EventsId As String = "69a16e5e-ad4e-4faf-a2d6-f2a7b9f80e42"
 #End Region
 
-    Private signs As String = "" 'neki znakovi
+    Private parentName As String = ""
 
     Private countObj As Integer = 0
     Private countImp As Integer = 0
@@ -61,38 +61,38 @@ Public Class load
     Private Sub ComputeOidForFolders()
         Dim i As Integer
         Dim j As Integer
-        Dim Obis As String
+        Dim oidPath As String
         Dim tmpx As String
-        Dim spizar As Integer
+        Dim spacePos As Integer
 
         i = 1
         While BufFld(i) IsNot Nothing
-            Obis = ""
+            oidPath = ""
             j = 0
 
             tmpx = BufFld(i)
-            spizar = tmpx.IndexOf(" ")
-            Obis = tmpx.Substring(spizar, tmpx.Length - spizar).Trim
-            signs = tmpx.Substring(0, spizar)
+            spacePos = tmpx.IndexOf(" ")
+            oidPath = tmpx.Substring(spacePos, tmpx.Length - spacePos).Trim
+            parentName = tmpx.Substring(0, spacePos)
 
             While 1 > 0
-                j = findObjectParents(signs)
+                j = findObjectParents(parentName)
                 If j = -1 Then
-                    If signs = "xxxxx" Then 'dodajem na kraju trap 
+                    If parentName = "xxxxx" Then 'dodajem na kraju trap 
                         Exit While
                     End If
 
-                    Obis = "!_" & Obis
+                    oidPath = "!_" & oidPath
                     Exit While
                 End If
 
                 tmpx = BufFld(j + 1)
-                spizar = tmpx.IndexOf(" ")
-                signs = tmpx.Substring(0, spizar)
-                Obis = tmpx.Substring(spizar, tmpx.Length - spizar).Trim & "_" & Obis
+                spacePos = tmpx.IndexOf(" ")
+                parentName = tmpx.Substring(0, spacePos)
+                oidPath = tmpx.Substring(spacePos, tmpx.Length - spacePos).Trim & "_" & oidPath
             End While
 
-            BufFld(i + 1) = Obis
+            BufFld(i + 1) = oidPath
             i += 3
         End While
     End Sub
@@ -129,35 +129,35 @@ Public Class load
     Private Sub ComputeOidForItems()
         Dim i As Integer
         Dim j As Integer
-        Dim Obis As String
+        Dim oidPath As String
         Dim tmpx As String
-        Dim spizar As Integer
+        Dim spacePos As Integer
 
         i = 6
         While BufObj(i) IsNot Nothing
-            Obis = ""  'Obis - konacna forma OID-a parent... 
+            oidPath = ""  'oidPath - konacna forma OID-a parent... 
             j = 0
 
             tmpx = BufObj(i)  'temp
-            spizar = tmpx.IndexOf(" ")
-            Obis = tmpx.Substring(spizar, tmpx.Length - spizar).Trim
-            signs = tmpx.Substring(0, spizar)
+            spacePos = tmpx.IndexOf(" ")
+            oidPath = tmpx.Substring(spacePos, tmpx.Length - spacePos).Trim
+            parentName = tmpx.Substring(0, spacePos)
 
-            j = findObjectParents(signs)
-            If j = -1 And signs <> "xxxxx" Then 'ovo se desava kad poslan mib nije parsiran i imamo prazno objekat 
+            j = findObjectParents(parentName)
+            If j = -1 And parentName <> "xxxxx" Then 'ovo se desava kad poslan mib nije parsiran i imamo prazno objekat 
                 BufObj(i + 1) = "?"
 
                 Dim objxx As String = ""
                 If (i - 6) >= 0 Then
                     objxx = BufObj(i - 6)
                 End If
-                unknownParent += "objcet " + objxx + " can't find its parent " + signs + " ; "
+                unknownParent += "objcet " + objxx + " can't find its parent " + parentName + " ; "
 
-            ElseIf j <> -1 Then 'ovo je za signs 
+            ElseIf j <> -1 Then 'ovo je za parentName 
                 tmpx = BufFld(j + 2)
-                BufObj(i + 1) = tmpx + "_" + Obis
+                BufObj(i + 1) = tmpx + "_" + oidPath
 
-            ElseIf signs = "xxxxx" Then 'svi koji nemaju parenta stavi se ispod trap 
+            ElseIf parentName = "xxxxx" Then 'svi koji nemaju parenta stavi se ispod trap 
                 BufObj(i + 1) = "1"
             End If
 
@@ -166,14 +166,14 @@ Public Class load
     End Sub
 
     ''' <summary>
-    ''' Index of the first folder name equal to signs (names at 0, 3, 6, ...), or -1.
+    ''' Index of the first folder name equal to parentName (names at 0, 3, 6, ...), or -1.
     ''' </summary>
-    Private Function findObjectParents(ByVal signs As String) As Integer
+    Private Function findObjectParents(ByVal parentName As String) As Integer
         Dim i As Integer
 
         i = 0
         While BufFld(i) IsNot Nothing
-            If BufFld(i) = signs Then
+            If BufFld(i) = parentName Then
                 Return i
             End If
             i += 3
