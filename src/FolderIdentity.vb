@@ -35,7 +35,7 @@ Public Class FolderIdentity
 
     Private Sub IdentityFld(ByVal replStr As String)
         Dim found As Boolean = True
-        Dim k As String
+        Dim k As Integer
         BufObj(CntObj) = tmp1.Replace(replStr, "").Trim()
         BufFld(CntFld) = BufObj(CntObj)
         CntObj += 1

@@ -150,8 +150,6 @@ Public Class FolderMultInOne
   ''' </summary>
   Private Function Pars(ByVal exp As String, ByVal Buf() As String) As String()
     Dim rx1 As New Regex("_+")
-    Dim rx2 As New Regex("[A-z,0-9]+ [0-9]+[\|]")
-    Dim rx3 As New Regex("[A-z,0-9]+ ")
     Dim rx4 As New Regex(" +")
     Dim [eNum] As Integer
    

@@ -82,8 +82,6 @@ Public Class Imp
       ' a later read keeps.
       If My.Computer.FileSystem.GetFileInfo(svMib).Exists = False And tmpImp.StartsWith("file not found") = False Then   'файл *.mib не найден, начинаю цикл перебора файлов
         CycleResult = CycleMib(Path0, tmpImp)
-
-        Dim Proverka1 As Boolean = CycleResult.StartsWith("file not found")
         BufImp(index) = CycleResult
       End If
       index += 1
@@ -138,7 +136,6 @@ Public Class Imp
   ''' </summary>
   Public Function CycleMib(ByVal Path As String, ByVal OldMibName As String) As String
     Dim dirInfo As DirectoryInfo
-    Dim subDir As DirectoryInfo()
     Dim subFile As FileInfo
     Dim file As FileInfo()
     
@@ -146,7 +143,6 @@ Public Class Imp
     
     dirInfo = New DirectoryInfo(Path)
 
-    subDir = dirInfo.GetDirectories(mask, SearchOption.TopDirectoryOnly)
     file = dirInfo.GetFiles(mask, SearchOption.TopDirectoryOnly)
 
     For Each subFile In file

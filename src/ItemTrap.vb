@@ -280,7 +280,6 @@ Public Class ItemTrap
             Dim j As Integer
             Dim pomo As Integer = 0
             Dim BufTmp() As String
-            Dim Perl As New System.Text.RegularExpressions.Regex("[A-z,0-9,_]\,")
             Dim k As Integer
             Dim txt As String
 

@@ -69,7 +69,7 @@ Public Class Metod
                     ' Drops the clauses between InStr and "::=", e.g. "ifIndex OBJECT-TYPE SYNTAX
                     ' Integer32 ... ::= { ifEntry 1 }" becomes "ifIndex OBJECT-TYPE ::= { ifEntry
                     ' 1 }".
-                    Cut1 = t.IndexOf(CType(InStr, String))
+                    Cut1 = t.IndexOf(InStr)
                     Cut2 = t.IndexOf("::=")
                     Cut3 = t.Length
 
@@ -77,7 +77,7 @@ Public Class Metod
                         delimiterOne = t.Substring(0, Cut1)
                         delimiterTwo = t.Substring(Cut2, Cut3 - Cut2)
 
-                        t = delimiterOne & CType(InStr, String) & " " & delimiterTwo
+                        t = delimiterOne & InStr & " " & delimiterTwo
                     End If
 
                     If t.IndexOf(";") > -1 Then

@@ -15,7 +15,7 @@ Public Class Sort
     Sub New(ByVal BufMan() As String)
         Dim minKey As String
         Dim key As String
-        Dim posuv As String
+        Dim posuv As Integer
         Dim pomocna As String
 
         '''''sortiraj linije u BufObj vezane za mib''''''
@@ -74,17 +74,17 @@ Public Class Sort
             If minKey = "aaa" Then
                 Exit Sub
             Else
-                RetBufMan(r - 0) = BufMan(CInt(posuv - 0))
-                RetBufMan(r - 1) = BufMan(CInt(posuv - 1))
-                RetBufMan(r - 2) = BufMan(CInt(posuv - 2))
-                RetBufMan(r - 3) = BufMan(CInt(posuv - 3))
-                RetBufMan(r - 4) = BufMan(CInt(posuv - 4))
-                RetBufMan(r - 5) = BufMan(CInt(posuv - 5))
-                RetBufMan(r - 6) = BufMan(CInt(posuv - 6))
-                RetBufMan(r - 7) = BufMan(CInt(posuv - 7))
+                RetBufMan(r) = BufMan(posuv)
+                RetBufMan(r - 1) = BufMan(posuv - 1)
+                RetBufMan(r - 2) = BufMan(posuv - 2)
+                RetBufMan(r - 3) = BufMan(posuv - 3)
+                RetBufMan(r - 4) = BufMan(posuv - 4)
+                RetBufMan(r - 5) = BufMan(posuv - 5)
+                RetBufMan(r - 6) = BufMan(posuv - 6)
+                RetBufMan(r - 7) = BufMan(posuv - 7)
                 ' The "*" marks the record as taken for later rounds and stays in the caller's
                 ' BufMan, after the copy.
-                BufMan(CInt(posuv - 1)) += "*"
+                BufMan(posuv - 1) += "*"
                 r += 8
             End If
         End While

@@ -11,7 +11,7 @@ Public Class UniqImp
 		Do While BufObj0(index) IsNot Nothing
 			If Not BufObj0(index + 0).StartsWith("*") Then
 				Dim obj As String = BufObj0(index + 0)
-				Dim index3 As String = index
+				Dim index3 As Integer = index
 				index2 = index
 				Do While BufObj0(index2) IsNot Nothing
 					If obj = BufObj0(index2 + 0) Then

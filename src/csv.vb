@@ -45,7 +45,7 @@ Public Class csv
             BufObj(j + 2) = "" '3.– DEFVAL 
             ' Column 4 is read as a number: 0 means writable and any other number read-only. A
             ' non-numeric value makes CDbl throw.
-            If CDbl(BufBas(Index, cOid + 4)) = CDbl(0) Then
+            If CDbl(BufBas(Index, cOid + 4)) = 0 Then
                 BufObj(j + 3) = "READ-WRITE" '4.– Тип метки доступа (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)
             Else
                 BufObj(j + 3) = "READ-ONLY" '4.– Тип метки доступа (READ-WRITE,READ-ONLY,TEXTUAL-CONVENTION  ........)

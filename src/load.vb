@@ -298,25 +298,19 @@ Public Class load
 
     Public ReadOnly Property Name() As String
         Get
-            Dim txt As String
-            txt = BufObj(posuv + 0)
-            Return txt
+            Return BufObj(posuv)
         End Get
     End Property
 
     Public ReadOnly Property Syntax() As String
         Get
-            Dim txt As String
-            txt = BufObj(posuv + 1)
-            Return txt
+            Return BufObj(posuv + 1)
         End Get
     End Property
 
     Public ReadOnly Property Units() As String
         Get
-            Dim txt As String
-            txt = BufObj(posuv + 2)
-            Return txt
+            Return BufObj(posuv + 2)
         End Get
     End Property
 
@@ -409,19 +403,13 @@ Public Class load
 
     Public ReadOnly Property Description() As String
         Get
-            Dim text As String
-
-            text = BufObj(posuv + 5)
-
-            Return text
+            Return BufObj(posuv + 5)
         End Get
     End Property
 
     Public ReadOnly Property Parent() As String
         Get
-            Dim txt As String
-            txt = BufObj(posuv + 6)
-            Return txt
+            Return BufObj(posuv + 6)
         End Get
     End Property
 
@@ -491,10 +479,7 @@ Public Class load
 
     Public ReadOnly Property CountOfExcludeObjects() As String
         Get
-            Dim txt As String
-            txt = Convert.ToDecimal(cntExclude).ToString
-
-            Return txt
+            Return cntExclude.ToString
         End Get
     End Property
 
